@@ -16,7 +16,7 @@ Public Module JK_OPT_Dodaj_VAT
 
     Public JK_Dokument As _Dokument
     Public JK_Kontrahenci As _Kontrahenci
-    Public JK_Rejestry As _RejestryVAT
+    Public JK_RejestryVAT As _RejestryVAT
     Public _Szukaj_Najpierw_NIP As Boolean = True
     Public Structure _RejestryVAT
         Dim RejestryVAT() As _RejestrVAT
@@ -535,11 +535,11 @@ Public Module JK_OPT_Dodaj_VAT
     Sub Dodaj_Vat_Sprzedaz(licznik As Integer)
         ' RejestryVAT stays Nothing until the first entry is added, so at least one entry must
         ' exist before this is called.
-        If JK_Rejestry.RejestryVAT.Length > 0 Then
+        If JK_RejestryVAT.RejestryVAT.Length > 0 Then
 
-            Dim licz As Integer = JK_Rejestry.RejestryVAT.Length
+            Dim licz As Integer = JK_RejestryVAT.RejestryVAT.Length
             Form_Status_Dodaj_Opis(IIf(_Czy_Wersja_Demo, "#C", "") & "Liczba dokumentów do przeniesienia: " & licz & IIf(_Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""))
-            For Each __rejestrVAT In JK_Rejestry.RejestryVAT
+            For Each __rejestrVAT In JK_RejestryVAT.RejestryVAT
                 ' licznik is passed ByVal and grows by one per entry, so the caller's start value
                 ' shifts the "(n z licz)" numbering. In demo mode it also counts toward the stop:
                 ' starting at 0, entries 1 and 2 are processed and the third ends the loop.
