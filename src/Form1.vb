@@ -485,7 +485,7 @@ Public Class Form1
         If _DataTable_FA.Rows.Count > 0 Then
             'Generuj dokumenty wynikające z zapisu VAT
 
-            Form_Status_Dodaj_Opis("Liczba dokumentów do przeniesienia: " & _DataTable_VAT.Rows.Count)
+            Form_Status_Dodaj_Opis("Liczba dokumentów do przeniesienia: " & _DataTable_FA.Rows.Count)
 
             If _Czy_Wersja_Demo Then Form_Status_Dodaj_Opis("#CWersja DEMO przenosi max 10 dokumentów.")
 
