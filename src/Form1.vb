@@ -216,6 +216,9 @@ Public Class Form1
 
                         'przypisanie kontrahenta
                         Dim rKontrahent_KNT As Kontrahent
+                        ' Dodaj_KNT and Uzyj_KNT_Nieokreslony read the customer from Dodaj_Vat_new's columns,
+                        ' one to the right of this layout's, so they get the row moved by one column.
+                        Dim rRow_KNT As Object = {Nothing}.Concat(rRow.ItemArray).ToArray
                         ' Customer resolution order: a non-empty NIP other than the configured one
                         ' is looked up by Knt_Nip, and a lookup that throws is treated as not
                         ' found and goes to Dodaj_KNT. The configured NIP also goes to Dodaj_KNT,
@@ -228,17 +231,17 @@ Public Class Form1
                                     ' filter string.
                                     rKontrahent_KNT = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip='" & rRow(15).ToString.Replace(" ", "").Replace("-", "").Trim.Replace("'", "''") & "'")
                                 Catch ex As Exception
-                                    rKontrahent_KNT = Dodaj_KNT(rRow)
+                                    rKontrahent_KNT = Dodaj_KNT(rRow_KNT)
                                 End Try
                             Else
                                 'Uzyj KONTRAHENTA NIEOKREŚLONEGO
-                                rKontrahent_KNT = Dodaj_KNT(rRow)
+                                rKontrahent_KNT = Dodaj_KNT(rRow_KNT)
                             End If
                         Else
                             'Uzyj KONTRAHENTA NIEOKREŚLONEGO                
                             Dim rKontrahent_KNT_new As New Kontrahent
                             rKontrahent_KNT_new = Nothing
-                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT_new, rRow)
+                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT_new, rRow_KNT)
                         End If
                         rZapisVatBP.Podmiot = rKontrahent_KNT
                         ' The record takes the NIP from the customer object. For the generic
@@ -267,9 +270,10 @@ Public Class Form1
                         Try
                             ' CDbl parses with the current culture, so dots are turned into commas
                             ' first. This assumes a culture whose decimal separator is a comma. An
-                            ' empty or non-numeric net cell throws here. The catch below then
-                            ' leaves this rate bracket out, while the other brackets and the save
-                            ' still go ahead.
+                            ' empty net cell throws here. The catch below then leaves this rate
+                            ' bracket out, while the other brackets and the save still go ahead. A
+                            ' net cell that is not empty but can't be booked with its VAT is thrown
+                            ' on, so the record is reported and not saved.
                             If CDbl(rRow(17).ToString.Replace(".", ",")) <> 0 Then
                                 Dim myVatElement As CDNRVAT.VATElement = rZapisVatBP.Elementy.AddNew()
                                 ' The rate is not read from the file but derived as VAT × 100 /
@@ -284,6 +288,7 @@ Public Class Form1
                                 myVatElement.VAT = rRow(18).ToString.Replace(".", ",")
                             End If
                         Catch ex As Exception
+                            If (rRow(17) & "").ToString.Trim <> "" Then Throw
                             oo()
                             'Nie przypisuj elementu jeżeli = 0
                         End Try
@@ -299,6 +304,7 @@ Public Class Form1
                                 myVatElement.VAT = rRow(20).ToString.Replace(".", ",")
                             End If
                         Catch ex As Exception
+                            If (rRow(19) & "").ToString.Trim <> "" Then Throw
                             oo()
 
                             'Nie przypisuj elementu jeżeli = 0
@@ -314,6 +320,7 @@ Public Class Form1
                                 myVatElement.VAT = rRow(22).ToString.Replace(".", ",")
                             End If
                         Catch ex As Exception
+                            If (rRow(21) & "").ToString.Trim <> "" Then Throw
                             oo()
 
                             'Nie przypisuj elementu jeżeli = 0
@@ -552,6 +559,7 @@ Public Class Form1
                                 myVatElement.VAT = rRow(19).ToString.Replace(".", ",")
                             End If
                         Catch ex As Exception
+                            If (rRow(18) & "").ToString.Trim <> "" Then Throw
                             oo()
                             'Nie przypisuj elementu jeżeli = 0
                         End Try
@@ -569,6 +577,7 @@ Public Class Form1
                                 myVatElement.VAT = rRow(22).ToString.Replace(".", ",")
                             End If
                         Catch ex As Exception
+                            If (rRow(21) & "").ToString.Trim <> "" Then Throw
                             oo()
 
                             'Nie przypisuj elementu jeżeli = 0
@@ -584,6 +593,7 @@ Public Class Form1
                                 myVatElement.VAT = 0
                             End If
                         Catch ex As Exception
+                            If (rRow(31) & "").ToString.Trim <> "" Then Throw
                             oo()
 
                             'Nie przypisuj elementu jeżeli = 0
@@ -746,12 +756,13 @@ Public Class Form1
         Refresh()
 
         tbl_Faktury_VAT_old = New ArrayList
+        liczba_faktur = 0
         Dim Err_ As Boolean = False
         If OpenFileDialog1.FileName <> "*.txt" Then
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
             Try
                 Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
-                Dim StreamReader As New System.IO.StreamReader(OpenFileDialog1.FileName)
+                Dim StreamReader As New System.IO.StreamReader(OpenFileDialog1.FileName, enc)
                 Try
                     Dim licz As Integer = 0
                     '55-Fa|4556|KowalskiX1|####Miejscowosc1####|####Ulica1####|934345677456|20.0|20.0|50.27|10.07|
@@ -846,6 +857,7 @@ Public Class Form1
 
                     If Err_ Then
                         JK_Progres_Ukryj(JK_Progres)
+                        StreamReader.Close()
                         Exit Sub
                     End If
 
@@ -886,9 +898,20 @@ Public Class Form1
         ' chosen in the combo box. The button is disabled afterwards, so importing again requires
         ' loading a file again.
         If JK_CDN_LogowanieAutomatyczne("KB;KP", Me.ComboBox_Bazy_Wielofirmowosc) = True Then
-            ' True selects the layout read by Dodaj_Vat_new. False selects Dodaj_Vat, whose FA
-            ' columns sit one position to the left.
-            If MalyPlik_FA Then
+            ' In JPK VAT mode the file's fields are those Wczytaj_PLIK_VAT_BP reads: NIP in 7, name
+            ' in 8, address in 9, document number in 10, issue date in 11 and net/VAT pairs in
+            ' 18/19, 20/21 and 22/23. Dodaj_Vat books its rows moved into its own layout.
+            ' Otherwise MalyPlik_FA True selects the layout read by Dodaj_Vat_new. False selects
+            ' Dodaj_Vat, whose FA columns sit one position to the left.
+            If RadioButton3.Checked Then
+                Dim DataTable_FA As DataTable = _DataTable_FA
+                _DataTable_FA = _DataTable_VAT.Clone
+                For Each rRow As DataRow In _DataTable_VAT.Rows
+                    _DataTable_FA.Rows.Add(Array.ConvertAll({0, 1, 2, 3, 4, 5, 11, 10, 8, 9, 10, 11, 12, 13, 14, 7, 16, 18, 19, 20, 21, 22, 23}, Function(k) rRow(k)))
+                Next
+                Dodaj_Vat()
+                _DataTable_FA = DataTable_FA
+            ElseIf MalyPlik_FA Then
                 Dodaj_Vat_new()
             Else
                 Dodaj_Vat()
@@ -917,6 +940,7 @@ Public Class Form1
         IIf(_Serwer_Integrated_Security = True, "Integrated Security=True", "user id=" & _Serwer_User & ";" _
         & "password=" & _Serwer_Haslo).ToString
 
+        Tabela_WykonajPolecenie_Baza_Command?.Connection?.Dispose()
         Dim myCon As SqlConnection = New SqlConnection(value)
         myCon.Open()
         Module_JK_Tabele.Tabela_WykonajPolecenie_Baza_Command = New SqlCommand()

@@ -5,7 +5,7 @@ Module Module_OPT_LogowanieAutomatyczne
     Public JK_OPT_Sesja
     Public JK_OPT_Login
     ''' <summary>
-    ''' Loaded on first use and then reused. Wylogowanie leaves it set.
+    ''' Loaded on first use and then reused until Wylogowanie clears it with the login.
     ''' </summary>
     Public JK_OPT_Nieokreslony = Nothing
 
@@ -168,6 +168,7 @@ Module Module_OPT_LogowanieAutomatyczne
     Public Sub Wylogowanie()
         Try
             JK_OPT_Login = Nothing
+            JK_OPT_Nieokreslony = Nothing
             JK_OPT_Application.UnlockApp()
             ' A second call finds the application Nothing. The exception is swallowed, so no
             ' status message is written.

@@ -76,11 +76,46 @@ Public Class ImportTesty
                 Dim Okno = NowyForm1()
                 Dim Wynik = Importuj(Okno, Plik({
                     FA("4231948758", "Stawki", "FV/1/ST", "100.00", "23.00", "43,48", "3,48", "50"),
-                    FA("4231948758", "Stawki", "FV/2/ST", "0", "0", "abc", "", "")}), Plik({V7("X", "")}))
+                    FA("4231948758", "Stawki", "FV/2/ST", "0", "0", "", "", ""),
+                    FA("4231948758", "Stawki", "FV/3/ST", "10", "2,3", "abc", "", "")}), Plik({V7("X", "")}))
 
                 Assert.Contains("dokument FV/1/ST, daty 2024-03-15 2024-03-15 2024-03-15, kontrahent 4231948758, NIP 4231948758, forma płatności , elementy: 23% 100,00 23,00; 8% 43,48 3,48; 0% 50,00 0,00, kody JPK: " & vbLf, Wynik(0))
                 Assert.Contains("dokument FV/2/ST, daty 2024-03-15 2024-03-15 2024-03-15, kontrahent 4231948758, NIP 4231948758, forma płatności , elementy: , kody JPK: " & vbLf, Wynik(0))
+                ' An amount that is not a number fails its record instead of dropping its bracket.
+                Assert.DoesNotContain("FV/3/ST", Wynik(0))
+                Assert.Contains("Błąd generowania zapisu VAT!", Wynik(1))
                 Okno.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Uklad_o_kolumne_w_lewo_zaklada_kontrahenta_z_wlasnych_kolumn()
+        NaWatkuUI(
+            Sub()
+                Dim Okno = NowyForm1()
+                Okno.MalyPlik_FA = False
+                ' The same row with its second field dropped, so every column sits one to the left.
+                Dim Wiersz = FA("5260181596", "Stary Układ", "FV/1/OLD", "100,00", "23,00")
+                Dim Wynik = Importuj(Okno, Plik({"F" & Wiersz.Substring(2)}), Plik({V7("X", "")}))
+
+                Assert.Equal("Kontrahent: 5260181596, NIP: 5260181596, nazwa: Stary Układ" & vbLf &
+                             "Zapis VAT: rejestr Sprzedaż, typ 2, dokument FV/1/OLD, daty 2024-03-15 2024-03-15 2024-03-15, kontrahent 5260181596, NIP 5260181596, forma płatności , elementy: 23% 100,00 23,00, kody JPK: " & vbLf,
+                             Wynik(0))
+                Okno.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Po_wylogowaniu_NIEOKRESLONY_jest_czytany_w_nowej_sesji()
+        NaWatkuUI(
+            Sub()
+                NowyForm1().Close()
+                Assert.True(JK_CDN_LogowanieAutomatyczne("KB;KP", Nothing))
+                Dim Pierwszy = JK_OPT_Uzyj_KNT_Nieokreslony(False, "", "", "Jan", "00-950", "Warszawa", "ul. Krótka 2")
+                Wylogowanie()
+                Assert.True(JK_CDN_LogowanieAutomatyczne("KB;KP", Nothing))
+                Assert.NotSame(Pierwszy, JK_OPT_Uzyj_KNT_Nieokreslony(False, "", "", "Ewa", "", "", ""))
+                Wylogowanie()
             End Sub)
     End Sub
 

@@ -140,6 +140,13 @@ Public Module Pomocnik
     Public Function Importuj(ByVal Okno As Form1, ByVal PlikFA As String, ByVal PlikV7 As String) As String()
         Odpowiadaj(Sub() Okno.Button_Wczytaj_FA.PerformClick(), PlikFA)
         Odpowiadaj(Sub() Okno.Button_Wczytaj_V7.PerformClick(), PlikV7)
+        Return Rozpocznij(Okno)
+    End Function
+
+    ''' <summary>
+    ''' Starts the import of what is loaded; returns as Importuj does.
+    ''' </summary>
+    Public Function Rozpocznij(ByVal Okno As Form1) As String()
         Dim Wyjscie As New StringWriter
         Dim Konsola = Console.Out
         Console.SetOut(Wyjscie)

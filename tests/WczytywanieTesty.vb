@@ -28,7 +28,7 @@ End Class
 
 Public Class WczytywanieTrybyTesty
     <Fact>
-    Public Sub Tryb_JPK_VAT_wczytuje_plik_VAT()
+    Public Sub Tryb_JPK_VAT_wczytuje_i_ksieguje_plik_VAT()
         NaWatkuUI(
             Sub()
                 Dim Okno = NowyForm1()
@@ -36,10 +36,16 @@ Public Class WczytywanieTrybyTesty
                 Assert.False(Okno.GroupBox1.Enabled)
                 Assert.True(Okno.Button_Wczytaj_VAT.Enabled)
 
-                Dim Komunikaty = Odpowiadaj(Sub() Okno.Button_Wczytaj_VAT.PerformClick(), Plik({"A|B|C", "D|E|F"}))
-                Assert.Equal({vbCrLf & vbCrLf & "Wczytano rekordów: 2"}, Komunikaty)
-                Assert.Equal("E", Okno._DataTable_VAT.Rows(1)(1))
+                ' NIP in 7, name in 8, address in 9, document in 10, dates in 11 and 12, net and VAT in 18 and 19.
+                Dim Komunikaty = Odpowiadaj(Sub() Okno.Button_Wczytaj_VAT.PerformClick(),
+                                            Plik({"V|||||||6281948218|Sklep Ósemka|ul. Krótka 2, 00-950 Warszawa|FV/1/VAT|2024-03-15|2024-03-16||||||100,00|23,00"}))
+                Assert.Equal({vbCrLf & vbCrLf & "Wczytano rekordów: 1"}, Komunikaty)
+                Assert.Equal("Sklep Ósemka", Okno._DataTable_VAT.Rows(0)(8))
                 Assert.True(Okno.Button_Zapisz.Enabled)
+
+                Assert.Equal("Kontrahent: 6281948218, NIP: 6281948218, nazwa: Sklep Ósemka" & vbLf &
+                             "Zapis VAT: rejestr Sprzedaż, typ 2, dokument FV/1/VAT, daty 2024-03-15 2024-03-15 2024-03-15, kontrahent 6281948218, NIP 6281948218, forma płatności , elementy: 23% 100,00 23,00, kody JPK: " & vbLf,
+                             Rozpocznij(Okno)(0))
 
                 Okno.RadioButton2.Checked = True
                 Assert.True(Okno.GroupBox1.Enabled)
