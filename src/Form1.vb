@@ -92,8 +92,7 @@ Public Class Form1
     ''' name from column 9 and the street from column 10.
     ''' </summary>
     Function Dodaj_KNT(pom_tab_TraNag_row As Object) As CDNHeal.Kontrahent
-        Dim rKontrahent_KNT As New CDNHeal.Kontrahent
-        rKontrahent_KNT = Nothing
+        Dim rKontrahent_KNT As CDNHeal.Kontrahent = Nothing
 
         ' The NIP is normalised by removing spaces and dashes before comparing, so " 123-456 78 "
         ' becomes "12345678". With the generic-customer radio button selected, no customer is ever
@@ -110,7 +109,6 @@ Public Class Form1
         'Sprawdz czy kontrahent istnieje
         sesja_KNT = JK_OPT_Login.CreateSession
         Try
-            sesja_KNT = JK_OPT_Login.CreateSession
             Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
             rKontrahent_KNT = Podmioty.addNew
 
@@ -239,9 +237,7 @@ Public Class Form1
                             End If
                         Else
                             'Uzyj KONTRAHENTA NIEOKREŚLONEGO                
-                            Dim rKontrahent_KNT_new As New Kontrahent
-                            rKontrahent_KNT_new = Nothing
-                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT_new, rRow_KNT)
+                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(Nothing, rRow_KNT)
                         End If
                         rZapisVatBP.Podmiot = rKontrahent_KNT
                         ' The record takes the NIP from the customer object. For the generic
@@ -357,7 +353,6 @@ Public Class Form1
                             ''Sub DodajGTU(ByVal Nazwa As String)
                             ''Property GTU(ByVal lp As System.Int32) As String
 
-                            Dim licznik_gtu As Integer = 0
                             Dim my_gtu As String
                             ' Columns 14 to 40 of the matched V7 row act as flags. Any non-empty
                             ' cell, whatever it holds, adds the code tied to its column index. The
@@ -365,7 +360,6 @@ Public Class Form1
                             ' different codes.
                             For pole As Integer = 14 To 40
                                 If (copy_Row_V7(pole) & "").ToString <> "" Then
-                                    licznik_gtu += 1
                                     my_gtu = ""
                                     Select Case pole
                                         Case 14
@@ -527,9 +521,7 @@ Public Class Form1
                             End If
                         Else
                             'Uzyj KONTRAHENTA NIEOKREŚLONEGO                
-                            Dim rKontrahent_KNT_new As New Kontrahent
-                            rKontrahent_KNT_new = Nothing
-                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT_new, rRow)
+                            rKontrahent_KNT = Uzyj_KNT_Nieokreslony(Nothing, rRow)
                         End If
                         rZapisVatBP.Podmiot = rKontrahent_KNT
                         rZapisVatBP.NipE = rKontrahent_KNT.NipE
@@ -627,11 +619,9 @@ Public Class Form1
                             ''Sub DodajGTU(ByVal Nazwa As String)
                             ''Property GTU(ByVal lp As System.Int32) As String
 
-                            Dim licznik_gtu As Integer = 0
                             Dim my_gtu As String
                             For pole As Integer = 14 To 40
                                 If (copy_Row_V7(pole) & "").ToString <> "" Then
-                                    licznik_gtu += 1
                                     my_gtu = ""
                                     Select Case pole
                                         Case 14

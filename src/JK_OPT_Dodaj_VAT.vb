@@ -153,10 +153,7 @@ Public Module JK_OPT_Dodaj_VAT
 
                 Dim _temp_GTU As _GTU = Nothing
                 _temp_GTU.kod = _GTU.Enum_Kod._Empty
-                Dim son As Boolean
-                son = [Enum].TryParse(Kod_GTU, True, _temp_GTU.kod)
-
-                If son Then
+                If [Enum].TryParse(Kod_GTU, True, _temp_GTU.kod) Then
                     If IsNothing(Atrybuty_GTU) Then
                         ReDim Preserve Atrybuty_GTU(0)
                     Else
@@ -645,16 +642,12 @@ Public Module JK_OPT_Dodaj_VAT
                         _Rejestr.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='" & (__rejestrVAT.FORMA_PLATNOSCI & "").Replace("'", "''") & "'")
 
 
-                        Dim __czy_wgrac_vat_odwr_0 As Boolean = False
-
                         For Each _pozycjaVAT In __rejestrVAT.PozycjeVAT
                             ' A line counts as reverse charge when CZY_VAT_ODWROCONY is "T" after
                             ' trimming, in either case. It gets rate 0, VAT 0 and no deduction,
                             ' and keeps its net. One such line is enough to set Rodzaj for the
                             ' whole document, and the other lines keep their own rate and VAT.
                             If (_pozycjaVAT.CZY_VAT_ODWROCONY & "").Trim.ToUpper = "T" Then
-                                __czy_wgrac_vat_odwr_0 = True
-
                                 ' jesli jest to vat odwrócony
                                 _Rejestr.Rodzaj = 5    ' odwrotne obciazenie
                                 Dim _el As CDNRVAT.VATElement = _Rejestr.Elementy.AddNew()

@@ -189,7 +189,6 @@ Module Module_OPT_LogowanieAutomatyczne
             JK_OPT_Nieokreslony = SesjaRobocza.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
         End If
         Dim NowyKontrahent As Object
-        NowyKontrahent = Type.GetType("CDNHeal.Kontrahent")
         ' This is the cached object, not a copy. Each call overwrites the data set by the previous
         ' caller.
         NowyKontrahent = JK_OPT_Nieokreslony
@@ -221,7 +220,6 @@ Module Module_OPT_LogowanieAutomatyczne
     Public Function JK_OPT_Dodaj_KNT(ByVal _czy_Nieokreslony As Boolean, ByVal _czy_Dodatkowe As Boolean, ByVal _Dodatkowe As String, ByVal _NIP As String, ByVal _Nazwa As String, ByVal _KodPocztowy As String, ByVal _Miasto As String, ByVal _Ulica As String)
 
         Dim NowyKontrahent As Object
-        NowyKontrahent = Type.GetType("CDNHeal.Kontrahent")
 
         If _czy_Nieokreslony Then
             JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PUżyję kontrahenta: !NIEOKREŚLONY!")
