@@ -135,7 +135,7 @@ Public Class Form1
             rKontrahent_KNT.Nazwa1 = Mid((pom_tab_TraNag_row(9) & "").ToString, 1, 50)
             rKontrahent_KNT.Nazwa2 = Mid((pom_tab_TraNag_row(9) & "").ToString, 51, 50)
             rKontrahent_KNT.Nazwa3 = Mid((pom_tab_TraNag_row(9) & "").ToString, 101, 50)
-            rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString & ""
+            rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString
 
             sesja_KNT.Save()
             Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & (pom_tab_TraNag_row(9) & "").ToString & " , NIP: " & value)
@@ -172,7 +172,7 @@ Public Class Form1
         rKontrahent_KNT.Nazwa2 = Mid((pom_tab_TraNag_row(9) & "").ToString, 51, 50)
         rKontrahent_KNT.Nazwa3 = Mid((pom_tab_TraNag_row(9) & "").ToString, 101, 50)
 
-        rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString & ""
+        rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString
 
         Return rKontrahent_KNT
     End Function

@@ -563,7 +563,7 @@ Public Module JK_OPT_Dodaj_VAT
                     Dim _KontrahentCDN As CDNHeal.Kontrahent
 
                     Try
-                        If (__rejestrVAT.NIP & "").ToString.Trim <> "" Then
+                        If (__rejestrVAT.NIP & "").Trim <> "" Then
                             ' The NIP from the file is stripped of spaces and dashes before
                             ' matching, for example "12-34 56" becomes "123456". Apostrophes are
                             ' doubled because the value is placed inside a quoted filter string.
