@@ -104,7 +104,7 @@ Public Class Form1
             Return rKontrahent_KNT
         End If
 
-        Dim value As String = (pom_tab_TraNag_row(16) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        Dim NIP_KNT As String = (pom_tab_TraNag_row(16) & "").ToString.Replace(" ", "").Replace("-", "").Trim
 
         'Sprawdz czy kontrahent istnieje
         sesja_KNT = JK_OPT_Login.CreateSession
@@ -115,15 +115,15 @@ Public Class Form1
             ' A return value of 0 from SprawdzNIP marks the NIP as invalid. The customer is then
             ' created without a NIP, with the current tick count as acronym and Finalny set to 1.
             ' A valid NIP becomes both the acronym and NipE, with Finalny 0.
-            If rKontrahent_KNT.NumerNIP.SprawdzNIP("", value) = 0 Then
+            If rKontrahent_KNT.NumerNIP.SprawdzNIP("", NIP_KNT) = 0 Then
                 'Błędny NIP
-                Form_Status_Dodaj_Opis("#PBłędny NIP: " & value & " !|Akronimem kontrahenta będzie: " & Now.Ticks)
-                value = ""
+                Form_Status_Dodaj_Opis("#PBłędny NIP: " & NIP_KNT & " !|Akronimem kontrahenta będzie: " & Now.Ticks)
+                NIP_KNT = ""
             End If
 
-            If value <> "" Then
-                rKontrahent_KNT.Akronim = value
-                rKontrahent_KNT.NipE = value
+            If NIP_KNT <> "" Then
+                rKontrahent_KNT.Akronim = NIP_KNT
+                rKontrahent_KNT.NipE = NIP_KNT
                 rKontrahent_KNT.Finalny = 0
             Else
                 rKontrahent_KNT.Akronim = Now.Ticks
@@ -138,7 +138,7 @@ Public Class Form1
             rKontrahent_KNT.Adres.Ulica = (pom_tab_TraNag_row(10) & "").ToString
 
             sesja_KNT.Save()
-            Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & (pom_tab_TraNag_row(9) & "").ToString & " , NIP: " & value)
+            Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & (pom_tab_TraNag_row(9) & "").ToString & " , NIP: " & NIP_KNT)
 
             ' After saving, the customer is read back by the acronym it was saved with, with
             ' apostrophes doubled for the filter.
@@ -146,7 +146,7 @@ Public Class Form1
             Return rKontrahent_KNT
 
         Catch ex As Exception
-            Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & (pom_tab_TraNag_row(9) & "").ToString & " , NIP: " & value & "|Użyję kontrahenta: !NIEOKREŚLONY!")
+            Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & (pom_tab_TraNag_row(9) & "").ToString & " , NIP: " & NIP_KNT & "|Użyję kontrahenta: !NIEOKREŚLONY!")
             rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, pom_tab_TraNag_row)
             Return rKontrahent_KNT
         End Try
@@ -910,28 +910,28 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
+    Private Sub ComboBox_Bazy_Wielofirmowosc_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
         ' Switching company through this combo box only applies for licence versions above 1.
         If _Licencja_WersjaNr <= 1 Then Exit Sub
 
-        Dim value As String
+        Dim con_string As String
 
         'Connection string, firma
         'Data Souce=serwer\SQLEXPRESS;initial catalog=firma;
 
-        Dim p() As String
+        Dim TablicaBazy() As String
         ' The combo text is split on ";", and the database name is taken from the second part.
-        ' Text without a ";" makes p(1) throw.
-        p = ComboBox_Bazy_Wielofirmowosc.Text.Split(";")
+        ' Text without a ";" makes TablicaBazy(1) throw.
+        TablicaBazy = ComboBox_Bazy_Wielofirmowosc.Text.Split(";")
         ' Builds a SQL Server connection string from the shared server settings, using either
         ' integrated security or a user id and password.
-        value = "Data Source=" & _Serwer & ";" & _
-        "Initial Catalog=" & p(1) & ";" & _
+        con_string = "Data Source=" & _Serwer & ";" & _
+        "Initial Catalog=" & TablicaBazy(1) & ";" & _
         IIf(_Serwer_Integrated_Security = True, "Integrated Security=True", "user id=" & _Serwer_User & ";" _
         & "password=" & _Serwer_Haslo).ToString
 
         Tabela_WykonajPolecenie_Baza_Command?.Connection?.Dispose()
-        Dim myCon As SqlConnection = New SqlConnection(value)
+        Dim myCon As SqlConnection = New SqlConnection(con_string)
         myCon.Open()
         Module_JK_Tabele.Tabela_WykonajPolecenie_Baza_Command = New SqlCommand()
         Tabela_WykonajPolecenie_Baza_Command.Connection = myCon

@@ -270,18 +270,18 @@ Public Module JK_OPT_Dodaj_VAT
         ''' </summary>
         Sub DodajKontrahentaJakGoNieMa_NIP(ByVal Kontrahent As _KONTRAHENT, ByVal Nip As String)
             Try
-                Dim war As Boolean = False
+                Dim _czy_jest_juz As Boolean = False
                 If Not IsNothing(Kontrahenci) Then
                     For Each __kontrahent In Kontrahenci
                         If Not IsNothing(__kontrahent.ADRESY) Then
                             If __kontrahent.ADRESY(0).NIP = Nip Then
-                                war = True
+                                _czy_jest_juz = True
                                 Exit For
                             End If
                         End If
                     Next
                 End If
-                If Not war Then
+                If Not _czy_jest_juz Then
                     If IsNothing(Kontrahenci) Then
                         ReDim Preserve Kontrahenci(0)
                     Else
@@ -295,16 +295,16 @@ Public Module JK_OPT_Dodaj_VAT
         End Sub
         Sub DodajKontrahentaJakGoNieMa_AKRONIM(ByVal Kontrahent As _KONTRAHENT, ByVal Akronim As String)
             Try
-                Dim war As Boolean = False
+                Dim _czy_jest_juz As Boolean = False
                 If Not IsNothing(Kontrahenci) Then
                     For Each __kontrahent In Kontrahenci
                         If __kontrahent.AKRONIM = Akronim Then
-                            war = True
+                            _czy_jest_juz = True
                             Exit For
                         End If
                     Next
                 End If
-                If Not war Then
+                If Not _czy_jest_juz Then
                     If IsNothing(Kontrahenci) Then
                         ReDim Preserve Kontrahenci(0)
                     Else

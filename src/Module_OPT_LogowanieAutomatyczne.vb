@@ -229,11 +229,11 @@ Module Module_OPT_LogowanieAutomatyczne
             'bez sprawdzenia czy npwy nie istnieje w bazie
             'bez wartości domyślnych !!
 
-            Dim _NIP_Kontrahenta_Bez_Cudzyslowow As String
-            _NIP_Kontrahenta_Bez_Cudzyslowow = _NIP.Replace(" ", "").Replace("-", "").Trim
+            Dim _NIP_Kontrahenta_Bez_Separatorow As String
+            _NIP_Kontrahenta_Bez_Separatorow = _NIP.Replace(" ", "").Replace("-", "").Trim
             ' A NIP that is empty after stripping goes straight to the unspecified counterparty,
             ' without opening a session.
-            If _NIP_Kontrahenta_Bez_Cudzyslowow <> "" Then
+            If _NIP_Kontrahenta_Bez_Separatorow <> "" Then
 
 
                 ' Any exception in this block, including one from Save, falls back to the
@@ -243,17 +243,17 @@ Module Module_OPT_LogowanieAutomatyczne
                     Dim SesjaMaster = JK_OPT_Login.CreateSession
                     Dim ObiektKontrahenta = SesjaMaster.CreateObject("CDN.Kontrahenci")
                     NowyKontrahent = ObiektKontrahenta.addNew
-                    If NowyKontrahent.NumerNIP.SprawdzNIP("", _NIP_Kontrahenta_Bez_Cudzyslowow) = 0 Then 'NIP jest niepoprawny (wartość domyślna)
-                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PBłędny NIP: " & _NIP_Kontrahenta_Bez_Cudzyslowow & " !|Akronimem kontrahenta będzie: !NIEOKREŚLONY!")
-                        _NIP_Kontrahenta_Bez_Cudzyslowow = ""
+                    If NowyKontrahent.NumerNIP.SprawdzNIP("", _NIP_Kontrahenta_Bez_Separatorow) = 0 Then 'NIP jest niepoprawny (wartość domyślna)
+                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PBłędny NIP: " & _NIP_Kontrahenta_Bez_Separatorow & " !|Akronimem kontrahenta będzie: !NIEOKREŚLONY!")
+                        _NIP_Kontrahenta_Bez_Separatorow = ""
                         ' The record from addNew is left unsaved. The raw _NIP, not the cleared
                         ' variable, is written to the unspecified counterparty.
                         NowyKontrahent = JK_OPT_Uzyj_KNT_Nieokreslony(_czy_Dodatkowe, _Dodatkowe, _NIP, _Nazwa, _KodPocztowy, _Miasto, _Ulica)
 
                     Else
                         ' The acronym is the NIP. The reload below looks the record up by it.
-                        NowyKontrahent.Akronim = _NIP_Kontrahenta_Bez_Cudzyslowow
-                        NowyKontrahent.NipE = _NIP_Kontrahenta_Bez_Cudzyslowow
+                        NowyKontrahent.Akronim = _NIP_Kontrahenta_Bez_Separatorow
+                        NowyKontrahent.NipE = _NIP_Kontrahenta_Bez_Separatorow
                         NowyKontrahent.Finalny = 0
                         NowyKontrahent.Nazwa1 = Mid(_Nazwa.Trim, 1, 50)
                         NowyKontrahent.Nazwa2 = Mid(_Nazwa.Trim, 51, 50)
@@ -269,7 +269,7 @@ Module Module_OPT_LogowanieAutomatyczne
 
                         SesjaMaster.Save()
 
-                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & _Nazwa.Trim & " , NIP: " & _NIP_Kontrahenta_Bez_Cudzyslowow)
+                        JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & _Nazwa.Trim & " , NIP: " & _NIP_Kontrahenta_Bez_Separatorow)
 
                         ' The saved record is read back by code. Single quotes are doubled for the
                         ' filter, e.g. O'K becomes O''K.
@@ -279,7 +279,7 @@ Module Module_OPT_LogowanieAutomatyczne
 
 
                 Catch ex As Exception
-                    JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & _Nazwa.Trim & " , NIP: " & _NIP_Kontrahenta_Bez_Cudzyslowow & "|Użyję kontrahenta: !NIEOKREŚLONY!")
+                    JK_Bibliotekax_4.Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & _Nazwa.Trim & " , NIP: " & _NIP_Kontrahenta_Bez_Separatorow & "|Użyję kontrahenta: !NIEOKREŚLONY!")
                     NowyKontrahent = JK_OPT_Uzyj_KNT_Nieokreslony(_czy_Dodatkowe, _Dodatkowe, _NIP, _Nazwa, _KodPocztowy, _Miasto, _Ulica)
                 End Try
             Else
